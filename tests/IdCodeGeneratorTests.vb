@@ -138,4 +138,113 @@ Public Class IdCodeGeneratorTests
 
 #End Region
 
+#Region "  ID range  "
+
+    <Fact>
+    Public Sub GetNewIDStartsAnEmptyRangeAtMinIDOrAt1()
+        Assert.Equal(1, IdCodeGenerator.GetNewID(dbUtil, cnn, 1, IdCodeGenerator.IDRangeType.Products))
+        Put("Insert Into IDRange Values (@p0, @p1, @p2, @p3)", 3, 1, 1000, 1999)
+        Assert.Equal(1000, IdCodeGenerator.GetNewID(dbUtil, cnn, 1, IdCodeGenerator.IDRangeType.Products))
+    End Sub
+
+    <Fact>
+    Public Sub GetNewIDGivesMinus1ForAUsedUpRange()
+        Put("Insert Into IDRange Values (@p0, @p1, @p2, @p3)", 3, 1, 1000, 1999)
+        Put("Insert Into Products Values (@p0)", 1999)
+        Assert.Equal(-1, IdCodeGenerator.GetNewID(dbUtil, cnn, 1, IdCodeGenerator.IDRangeType.Products))
+    End Sub
+
+    <Fact>
+    Public Sub GetNewIDFallsBackToLevel0ForLevel1Only()
+        Put("Insert Into IDRange Values (@p0, @p1, @p2, @p3)", 3, 0, 1000, 1999)
+        Assert.Equal(1000, IdCodeGenerator.GetNewID(dbUtil, cnn, 1, IdCodeGenerator.IDRangeType.Products))
+        Assert.Equal(1, IdCodeGenerator.GetNewID(dbUtil, cnn, 2, IdCodeGenerator.IDRangeType.Products))
+    End Sub
+
+    <Fact>
+    Public Sub GetNewIDGivesMinus1AndRollsBackWhenAQueryFails()
+        Put("Drop Table Products")
+        Assert.Equal(-1, IdCodeGenerator.GetNewID(dbUtil, cnn, 1, IdCodeGenerator.IDRangeType.Products))
+        cnn.BeginTransaction().Rollback()
+    End Sub
+
+#End Region
+
+#Region "  Code layout  "
+
+    <Theory>
+    <InlineData(IdCodeGenerator.CodeSettingType.MonthYear, "G1032400001")>
+    <InlineData(IdCodeGenerator.CodeSettingType.YearOnly, "G12400001")>
+    <InlineData(IdCodeGenerator.CodeSettingType.NoYearMonth, "G100001")>
+    Public Sub AutoCreateNewMemberCodeLaysOutThePeriod(setting As Integer, expected As String)
+        Put("Insert Into Property Values (@p0, @p1, @p2, @p3)", setting, 5, 0, 0)
+        Put("Insert Into MemberGroup Values (@p0, @p1)", 1, "G1")
+        Assert.Equal(expected, IdCodeGenerator.AutoCreateNewMemberCode(dbUtil, cnn, 1, 0, march2024))
+    End Sub
+
+    <Fact>
+    Public Sub AutoCreateNewMemberCodeWithShopCodeUsesTheShop()
+        Put("Insert Into Property Values (@p0, @p1, @p2, @p3)", 5, 5, 0, 0)
+        Put("Insert Into MemberGroup Values (@p0, @p1)", 1, "G1")
+        Put("Insert Into ProductLevel Values (@p0, @p1)", 7, "S7")
+        Put("Insert Into MaxMemberCode Values (@p0, 0, 0, @p1), (@p2, 0, 0, @p3)", 1, 99, 7, 9)
+        Assert.Equal("S700010", IdCodeGenerator.AutoCreateNewMemberCode(dbUtil, cnn, 1, 7, march2024))
+    End Sub
+
+    <Fact>
+    Public Sub AutoCreateNewMemberCodeWithYearSetting1ShiftsOnlyThePrintedYear()
+        Put("Insert Into Property Values (@p0, @p1, @p2, @p3)", 1, 5, 1, 1)
+        Put("Insert Into MemberGroup Values (@p0, @p1)", 1, "G1")
+        Put("Insert Into MaxMemberCode Values (@p0, @p1, @p2, @p3)", 1, 3, 2024, 41)
+        Assert.Equal("G1670300042", IdCodeGenerator.AutoCreateNewMemberCode(dbUtil, cnn, 1, 0, march2024))
+    End Sub
+
+    <Fact>
+    Public Sub AutoCreateNewMemberCodeWithNullGroupCodeHasNoPrefixAndKeepsALongCounter()
+        Put("Insert Into Property Values (@p0, @p1, @p2, @p3)", 1, 5, 1, 0)
+        Put("Insert Into MemberGroup Values (@p0, @p1)", 1, DBNull.Value)
+        Put("Insert Into MaxMemberCode Values (@p0, @p1, @p2, @p3)", 1, 3, 2024, 123455)
+        Assert.Equal("2403123456", IdCodeGenerator.AutoCreateNewMemberCode(dbUtil, cnn, 1, 0, march2024))
+    End Sub
+
+#End Region
+
+#Region "  Counter keys and recording  "
+
+    <Theory>
+    <InlineData(IdCodeGenerator.CodeResetType.NoReset)>
+    <InlineData(IdCodeGenerator.CodeResetType.ResetEveryYear)>
+    Public Sub AutoCreateNewMemberCodeReadsTheRecordedCounter(reset As Integer)
+        Put("Insert Into Property Values (@p0, @p1, @p2, @p3)", 4, 5, reset, 0)
+        Put("Insert Into MemberGroup Values (@p0, @p1)", 1, "G1")
+        IdCodeGenerator.InsertUpdateMaxMemberCode(dbUtil, cnn, 1, 0, "G100042", march2024)
+        Assert.Equal("G100043", IdCodeGenerator.AutoCreateNewMemberCode(dbUtil, cnn, 1, 0, march2024))
+    End Sub
+
+    <Fact>
+    Public Sub InsertUpdateMaxMemberCodeOnlyRaisesTheMaximum()
+        Put("Insert Into Property Values (@p0, @p1, @p2, @p3)", 1, 5, 1, 0)
+        Put("Insert Into MaxMemberCode Values (@p0, @p1, @p2, @p3)", 1, 3, 2024, 42)
+        IdCodeGenerator.InsertUpdateMaxMemberCode(dbUtil, cnn, 1, 0, "G1240300007", march2024)
+        Assert.Equal(42, dbUtil.List("Select MaxCodeNumber From MaxMemberCode", cnn).Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub InsertUpdateMaxMemberCodeRecordsNothingForManual()
+        Put("Insert Into Property Values (@p0, @p1, @p2, @p3)", 0, 5, 0, 0)
+        IdCodeGenerator.InsertUpdateMaxMemberCode(dbUtil, cnn, 1, 0, "G100042", march2024)
+        Assert.Equal(0, dbUtil.List("Select * From MaxMemberCode", cnn).Rows.Count)
+    End Sub
+
+    <Theory>
+    <InlineData("00042")>
+    <InlineData("G10004A")>
+    Public Sub InsertUpdateMaxMemberCodeRecords0ForAShortOrNonNumericCode(code As String)
+        Put("Insert Into Property Values (@p0, @p1, @p2, @p3)", 4, 5, 0, 0)
+        IdCodeGenerator.InsertUpdateMaxMemberCode(dbUtil, cnn, 1, 0, code, march2024)
+        Assert.Equal(0, dbUtil.List("Select MaxCodeNumber From MaxMemberCode", cnn).Rows(0)(0))
+    End Sub
+
+#End Region
+
 End Class
