@@ -511,9 +511,9 @@ Public Class IdCodeGenerator
                 groupID = memberGroupID
         End Select
 
-        ' The code must be longer than NoDigit, so a code that is only the counter records 0. With
-        ' 5 digits, "G1240300042" gives "00042", which is 42.
-        If Len(memberCode) < codeSetting.NoDigit + 1 Then
+        ' The counter is the last NoDigit characters, and a shorter code records 0. With 5 digits,
+        ' "G1240300042" gives "00042", which is 42, and so does "00042" alone.
+        If Len(memberCode) < codeSetting.NoDigit Then
             codeNumber = 0
         Else
             memberCode = Mid(memberCode, Len(memberCode) - codeSetting.NoDigit + 1)

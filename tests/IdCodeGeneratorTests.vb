@@ -236,13 +236,15 @@ Public Class IdCodeGeneratorTests
         Assert.Equal(0, dbUtil.List("Select * From MaxMemberCode", cnn).Rows.Count)
     End Sub
 
+    ' A code that is only the counter, as a group with a NULL code gives, is recorded too.
     <Theory>
-    <InlineData("00042")>
-    <InlineData("G10004A")>
-    Public Sub InsertUpdateMaxMemberCodeRecords0ForAShortOrNonNumericCode(code As String)
+    <InlineData("00042", 42)>
+    <InlineData("0042", 0)>
+    <InlineData("G10004A", 0)>
+    Public Sub InsertUpdateMaxMemberCodeRecordsTheLastNoDigitCharactersOr0(code As String, expected As Integer)
         Put("Insert Into Property Values (@p0, @p1, @p2, @p3)", 4, 5, 0, 0)
         IdCodeGenerator.InsertUpdateMaxMemberCode(dbUtil, cnn, 1, 0, code, march2024)
-        Assert.Equal(0, dbUtil.List("Select MaxCodeNumber From MaxMemberCode", cnn).Rows(0)(0))
+        Assert.Equal(expected, dbUtil.List("Select MaxCodeNumber From MaxMemberCode", cnn).Rows(0)(0))
     End Sub
 
 #End Region
