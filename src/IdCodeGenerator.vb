@@ -59,7 +59,7 @@ Public Class IdCodeGenerator
         Dim maxID As Integer
         Dim minID As Integer
         Dim queryStatement As String
-        Dim queryFiled As String
+        Dim queryField As String
         Dim paramString As String
         Dim sqlString As String
         Dim rangeTypeID As Integer
@@ -67,75 +67,75 @@ Public Class IdCodeGenerator
         Select Case IDType
             Case IDRangeType.ProductGroup
                 queryStatement = "Select Max(ProductGroupID) + 1 as NewID From ProductGroup "
-                queryFiled = "ProductGroupID"
+                queryField = "ProductGroupID"
                 rangeTypeID = 1
             Case IDRangeType.ProductDept
                 queryStatement = "Select Max(ProductDeptID) + 1 as NewID From ProductDept "
-                queryFiled = "ProductDeptID"
+                queryField = "ProductDeptID"
                 rangeTypeID = 2
             Case IDRangeType.Products
                 queryStatement = "Select Max(ProductID) + 1 as NewID From Products "
-                queryFiled = "ProductID"
+                queryField = "ProductID"
                 rangeTypeID = 3
             Case IDRangeType.MemberGroup
                 queryStatement = "Select Max(MemberGroupID) + 1 as NewID From MemberGroup "
-                queryFiled = "MemberGroupID"
+                queryField = "MemberGroupID"
                 rangeTypeID = 4
             Case IDRangeType.Members
                 queryStatement = "Select Max(MemberID) + 1 as NewID From Members "
-                queryFiled = "MemberID"
+                queryField = "MemberID"
                 rangeTypeID = 5
             Case IDRangeType.StaffRole
                 queryStatement = "Select Max(StaffRoleID) + 1 as NewID From StaffRole "
-                queryFiled = "StaffRoleID"
+                queryField = "StaffRoleID"
                 rangeTypeID = 6
             Case IDRangeType.Staffs
                 queryStatement = "Select Max(StaffID) + 1 as NewID From Staffs "
-                queryFiled = "StaffID"
+                queryField = "StaffID"
                 rangeTypeID = 7
             Case IDRangeType.ComputerName
                 queryStatement = "Select Max(ComputerID) + 1 as NewID From ComputerName "
-                queryFiled = "ComputerID"
+                queryField = "ComputerID"
                 rangeTypeID = 8
             Case IDRangeType.MaterialGroup
                 queryStatement = "Select Max(MaterialGroupID) + 1 as NewID From MaterialGroup "
-                queryFiled = "MaterialGroupID"
+                queryField = "MaterialGroupID"
                 rangeTypeID = 9
             Case IDRangeType.MaterialDept
                 queryStatement = "Select Max(MaterialDeptID) + 1 as NewID From MaterialDept "
-                queryFiled = "MaterialDeptID"
+                queryField = "MaterialDeptID"
                 rangeTypeID = 10
             Case IDRangeType.Materials
                 queryStatement = "Select Max(MaterialID) + 1 as NewID From Materials "
-                queryFiled = "MaterialID"
+                queryField = "MaterialID"
                 rangeTypeID = 11
             Case IDRangeType.UnitLarge
                 queryStatement = "Select Max(UnitLargeID) + 1 as NewID From UnitLarge "
-                queryFiled = "UnitLargeID"
+                queryField = "UnitLargeID"
                 rangeTypeID = 12
             ' Range type numbers are the IDRange keys and do not follow the enum order: UnitRatio
             ' is 13 and UnitSmall is 14.
             Case IDRangeType.UnitRatio
                 queryStatement = "Select Max(UnitID) + 1 as NewID From UnitRatio "
-                queryFiled = "UnitID"
+                queryField = "UnitID"
                 rangeTypeID = 13
             Case IDRangeType.UnitSmall
                 queryStatement = "Select Max(UnitSmallID) + 1 as NewID From UnitSmall "
-                queryFiled = "UnitSmallID"
+                queryField = "UnitSmallID"
                 rangeTypeID = 14
             Case IDRangeType.Vendor
                 queryStatement = "Select Max(VendorID) + 1 as NewID From Vendors "
-                queryFiled = "VendorID"
+                queryField = "VendorID"
                 rangeTypeID = 15
             Case IDRangeType.ProductPriceUsingProduct
                 queryStatement = "Select Max(ProductPriceID) + 1 as NewID From ProductPrice "
-                queryFiled = "ProductPriceID"
+                queryField = "ProductPriceID"
                 ' This shares range type 1 with ProductGroup, so both read their limits from the
                 ' same IDRange row.
                 rangeTypeID = 1
             Case Else
                 queryStatement = ""
-                queryFiled = ""
+                queryField = ""
         End Select
 
         'Get RangeID
@@ -165,16 +165,16 @@ Public Class IdCodeGenerator
         End If
 
         If minID <> -1 Then
-            paramString = " Where " & queryFiled & " >= " & minID
+            paramString = " Where " & queryField & " >= " & minID
         Else
             paramString = ""
         End If
 
         If maxID <> -1 Then
             If paramString <> "" Then
-                paramString = paramString & " AND " & queryFiled & " <= " & maxID
+                paramString = paramString & " AND " & queryField & " <= " & maxID
             Else
-                paramString = " Where " & queryFiled & " <= " & maxID
+                paramString = " Where " & queryField & " <= " & maxID
             End If
 
         End If
